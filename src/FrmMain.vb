@@ -463,9 +463,10 @@ Public Class FrmMain
                         ' Result timestamp [11], else [12]
                         Dim valueDateTime As String = Part_arr(aRec, 11)
                         If valueDateTime = "" Then valueDateTime = Part_arr(aRec, 12)
-                        ' Only the first 14 characters, yyyyMMddHHmmss, are parsed. Shorter values
-                        ' leave the time unchanged.
-                        If valueDateTime.Length >= 14 Then DateTime.TryParseExact(valueDateTime.Substring(0, 14), "yyyyMMddHHmmss", CultureInfo.InvariantCulture, DateTimeStyles.None, resultDatetime)
+                        ' Only the first 14 characters, yyyyMMddHHmmss, are parsed. Shorter or
+                        ' unreadable values leave the time unchanged.
+                        Dim parsedDatetime As DateTime
+                        If valueDateTime.Length >= 14 AndAlso DateTime.TryParseExact(valueDateTime.Substring(0, 14), "yyyyMMddHHmmss", CultureInfo.InvariantCulture, DateTimeStyles.None, parsedDatetime) Then resultDatetime = parsedDatetime
                         If testName = "" OrElse Not RADIO_SAVE_TYPES.Contains(flag) Then
                             ' Undefined test or a result type that is not saved
                             Continue For
