@@ -21,6 +21,11 @@ Public Class dlgLicense
             Me.Close()
         Else
             MsgBox("Invalid License Key", MsgBoxStyle.Critical)
+            ' Under Mono the closed message box stays owned by this dialog and undisposed, and its
+            ' finalizer fails when End stops the program; it is disposed here
+            For Each owned As Form In Me.OwnedForms
+                owned.Dispose()
+            Next
         End If
     End Sub
 
