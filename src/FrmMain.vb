@@ -74,7 +74,7 @@ Public Class FrmMain
 
     Private Sub FrmMain_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
-        Dim License = Licensing.GenerateHash(Mid(String.Format("{0:X}", Licensing.SystemSerialNumber().GetHashCode()), 5, 4) + "-" + Mid(String.Format("{0:X}", Licensing.CpuId().GetHashCode()), 5, 4))
+        Dim License = Licensing.GenerateHash(Licensing.RequestCode())
         If My.Settings.LicenseKey <> "" Then
             ' The first character of the stored key is a digit giving the 1-based start position
             ' in License. The key must be that digit followed by the six characters found there,

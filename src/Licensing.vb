@@ -12,6 +12,12 @@ Module Licensing
         End Using
     End Function
 
+    ' The request code of this PC, shown by dlgLicense and hashed by FrmMain_Load; the vendor makes
+    ' the key from it
+    Public Function RequestCode() As String
+        Return Mid(String.Format("{0:X}", SystemSerialNumber().GetHashCode()), 5, 4) + "-" + Mid(String.Format("{0:X}", CpuId().GetHashCode()), 5, 4)
+    End Function
+
     Public Function SystemSerialNumber() As String
         Return WmiValue("Win32_BIOS", "SerialNumber")
     End Function

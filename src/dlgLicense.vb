@@ -1,12 +1,7 @@
 Public Class dlgLicense
 
-    ' The request code is the text that FrmMain_Load hashes; the vendor makes the key from it
-    Private Function RequestCode() As String
-        Return Mid(String.Format("{0:X}", Licensing.SystemSerialNumber().GetHashCode()), 5, 4) + "-" + Mid(String.Format("{0:X}", Licensing.CpuId().GetHashCode()), 5, 4)
-    End Function
-
     Private Sub dlgLicense_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        txtRequestCode.Text = RequestCode()
+        txtRequestCode.Text = Licensing.RequestCode()
     End Sub
 
     Private Sub OK_Button_Click(sender As Object, e As EventArgs) Handles OK_Button.Click
@@ -14,7 +9,7 @@ Public Class dlgLicense
         ' The same rule as FrmMain_Load: a digit 1-9 giving the start position in the hash,
         ' followed by the six characters found there
         If key.Length = 7 AndAlso "123456789".Contains(key.Substring(0, 1)) AndAlso
-           key.Substring(1) = Mid(Licensing.GenerateHash(RequestCode()), CInt(key.Substring(0, 1)), 6) Then
+           key.Substring(1) = Mid(Licensing.GenerateHash(Licensing.RequestCode()), CInt(key.Substring(0, 1)), 6) Then
             My.Settings.LicenseKey = key
             My.Settings.Save()
             Me.DialogResult = System.Windows.Forms.DialogResult.OK
