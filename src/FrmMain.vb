@@ -654,7 +654,7 @@ Public Class FrmMain
                 c.Headers(HttpRequestHeader.Accept) = "application/json"
                 Response = c.DownloadString(URL)
             End Using
-            AddGridRow("API Query", sampleNo & " → " & (If(Response.Replace(vbLf, ""), "(empty)")))
+            AddGridRow("API Query", sampleNo & " → " & (If(Response.Replace(vbLf, "") = "", "(empty)", Response.Replace(vbLf, ""))))
             SaveAnalyzerLOG("[API GET] " & URL & " => " & Response.Replace(vbLf, ""))
 
             ' The lookup may return one record (or a one-element array); the
@@ -722,7 +722,7 @@ Public Class FrmMain
                 Response = c.UploadString(URL, "POST", res)
             End Using
             AddGridRow("API Sent", display & " = " & Value)
-            AddGridRow("API Reply", display & " → " & (If(Response.Replace(vbLf, ""), "(empty)")))
+            AddGridRow("API Reply", display & " → " & (If(Response.Replace(vbLf, "") = "", "(empty)", Response.Replace(vbLf, ""))))
             SaveAnalyzerLOG("[API POST] " & res & " => " & Response.Replace(vbLf, ""))
 
         Catch ex As WebException
