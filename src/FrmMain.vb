@@ -421,7 +421,7 @@ Public Class FrmMain
         Dim SampleNumber As String = ""
         Dim PatientOfSample As Boolean = False
         Dim resultDatetime As DateTime = Now
-        Dim PatientOrder As String = ""
+        Dim currentTest As String = ""
         For Each rec As String In recs
             Try
                 Dim aRec() As String = rec.Split("|")
@@ -432,17 +432,17 @@ Public Class FrmMain
                         PatientCode = Unescape(Part_arr(aRec, 3))
                     Case "O"
                         ' Order: accession number and sample type
-                        Dim PID As String = Unescape(Part_arr(aRec, 2))
-                        Dim PatientID As String = Part_arr(Part_arr(aRec, 3).Split(Chr(94)), 0).Replace(" ", "").ToUpper
+                        Dim accession As String = Unescape(Part_arr(aRec, 2))
+                        Dim sampleType As String = Part_arr(Part_arr(aRec, 3).Split(Chr(94)), 0).Replace(" ", "").ToUpper
                         ' Only orders whose field 3 starts with "SAMPLE" (after removing spaces
                         ' and uppercasing) are saved. Every later R and C record is skipped until
                         ' the next O.
-                        PatientOfSample = PatientID.StartsWith("SAMPLE")
-                        SampleNumber = If(PID <> "", PID, PatientCode)
+                        PatientOfSample = sampleType.StartsWith("SAMPLE")
+                        SampleNumber = If(accession <> "", accession, PatientCode)
                         ' The time is reset for each O. Within one order, an R record without a
                         ' usable timestamp keeps the time of the R before it.
                         resultDatetime = Now
-                        PatientOrder = ""
+                        currentTest = ""
                         If Not PatientOfSample Then
                             LogXN("Radiometer " & Part_arr(aRec, 3) & " message ignored (not a patient sample)")
                         ElseIf SampleNumber = "" Then
@@ -456,10 +456,10 @@ Public Class FrmMain
                         End If
                         ' Component 3 of field 2 is the test name and component 4 is the result
                         ' type flag.
-                        Dim rCH() As String = Part_arr(aRec, 2).Split(Chr(94))
-                        Dim testName As String = Unescape(Part_arr(rCH, 3))
-                        Dim flag As String = If(rCH.Length >= 5, rCH(4).Trim().ToUpper(), "")
-                        PatientOrder = testName
+                        Dim testIdParts() As String = Part_arr(aRec, 2).Split(Chr(94))
+                        Dim testName As String = Unescape(Part_arr(testIdParts, 3))
+                        Dim flag As String = If(testIdParts.Length >= 5, testIdParts(4).Trim().ToUpper(), "")
+                        currentTest = testName
                         ' Result timestamp [11], else [12]
                         Dim valueDateTime As String = Part_arr(aRec, 11)
                         If valueDateTime = "" Then valueDateTime = Part_arr(aRec, 12)
@@ -487,7 +487,7 @@ Public Class FrmMain
                             Continue For
                         End If
                         Dim comment As String = Unescape(Part_arr(aRec, 3)).Replace("^", " ")
-                        If comment <> "" Then AddGridRow("Analyzer", SampleNumber & If(PatientOrder <> "", " / " & PatientOrder, "") & ": " & comment)
+                        If comment <> "" Then AddGridRow("Analyzer", SampleNumber & If(currentTest <> "", " / " & currentTest, "") & ": " & comment)
 
                 End Select
             Catch ex As Exception
