@@ -109,7 +109,7 @@ Public Class FrmMain
         Dim listenAddr As IPAddress = Nothing
         Dim listenPort As Integer
         If Not IPAddress.TryParse(My.Settings.erba_ip, listenAddr) OrElse
-           Not Integer.TryParse(My.Settings.erba_port.ToString(), listenPort) Then
+           Not Integer.TryParse(My.Settings.erba_port, listenPort) Then
             SetStatus("Invalid listener IP/port in settings", Color.Red)
             Exit Sub
         End If
@@ -349,7 +349,7 @@ Public Class FrmMain
         Try
             ShowXNTraffic("RX", text)
             ' LF is dropped and records are split on CR, and empty records are removed.
-            Dim rec As String() = text.Replace(Chr(10), "").Split(New Char() {CChar(vbCr)}, StringSplitOptions.RemoveEmptyEntries)
+            Dim rec As String() = text.Replace(vbLf, "").Split(New Char() {CChar(vbCr)}, StringSplitOptions.RemoveEmptyEntries)
 
             ' --- Patient data queries ---
 
@@ -368,13 +368,12 @@ Public Class FrmMain
 
                 ' Run the lookup and send the reply on a worker thread so the
                 ' reader keeps handling the instrument's bytes
-                Dim resendLink As AstmLink = link
                 ' SendAstm waits for ACK, NAK and EOT bytes that only this reader thread delivers
                 ' through Replies. Sending from here would block the reader, and every wait would
                 ' run out after 15 s, so the lookup and reply run on a separate task.
                 Task.Factory.StartNew(Sub()
-                                          Dim resend As List(Of String) = BuildRadioPatientResponse(Pid, ONum)
-                                          If resend IsNot Nothing Then SendAstm(resendLink, resend, 1)
+                                          Dim response As List(Of String) = BuildRadioPatientResponse(Pid, ONum)
+                                          If response IsNot Nothing Then SendAstm(link, response, 1)
                                       End Sub)
                 Exit Sub
             End If
@@ -505,7 +504,7 @@ Public Class FrmMain
         If String.IsNullOrEmpty(s) Then Return ""
         ' "&&" is replaced by a placeholder first, so the ampersand it stands for cannot start
         ' another escape sequence.
-        Return s.Replace("&&", Chr(0)).Replace("&^", "^").Replace("&|", "|").Replace("&\", "\").Replace(Chr(0), "&").Trim()
+        Return s.Replace("&&", vbNullChar).Replace("&^", "^").Replace("&|", "|").Replace("&\", "\").Replace(vbNullChar, "&").Trim()
     End Function
 
     ' ---------------------------------------------------------------------
