@@ -451,7 +451,6 @@ Partial Class FrmMain
     Friend WithEvents Data As System.Windows.Forms.DataGridViewTextBoxColumn
     Friend WithEvents btnEditErba As System.Windows.Forms.Button
     Friend WithEvents TWait As System.Windows.Forms.Timer
-    Friend WithEvents Button2 As System.Windows.Forms.Button
     Friend WithEvents Label2 As Label
     Friend WithEvents TxtEndPoint As TextBox
     Friend WithEvents txtDeviceID As TextBox
