@@ -92,14 +92,17 @@ Public Class FrmMainTests
     <Fact>
     Public Sub FailedUploadIsKeptAsPending()
         Dim sample As String = "PEND" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim pending As String = Path.Combine(Application.CommonAppDataPath, "Pending", "Pending_Uploads.txt")
+        ' The file is read only once it has grown: under Mono a reader holding it open makes the
+        ' program's append fail
+        Dim before As Long = If(File.Exists(pending), New FileInfo(pending).Length, 0)
         Dim s As NetworkStream = ConnectAnalyzer("http://127.0.0.1:" & FreePort())
         Assert.Equal(Acks(3), SendMessage(s, "O|1|" & sample & "|SAMPLE", "R|1|^^^pH|7.41"))
-        Dim pending As String = Path.Combine(Application.CommonAppDataPath, "Pending", "Pending_Uploads.txt")
         For i As Integer = 1 To 150
-            If File.Exists(pending) AndAlso File.ReadAllText(pending).Contains("""sample_id"":""" & sample & """") Then Return
+            If File.Exists(pending) AndAlso New FileInfo(pending).Length > before Then Exit For
             Thread.Sleep(100)
         Next
-        Assert.Fail("no pending upload for " & sample)
+        Assert.Contains("""sample_id"":""" & sample & """", File.ReadAllText(pending))
     End Sub
 
     <Fact>
